@@ -1,0 +1,11 @@
+# `make` builds everything; `make test` builds it and runs the tests under Xvfb.
+NUGET_PACKAGES ?= $(HOME)/.nuget/packages
+RUNNER = $(NUGET_PACKAGES)/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+
+build:
+	dotnet build tests
+
+test: build
+	xvfb-run -a mono $(RUNNER) tests/bin/Debug/net48/ContourPlotControl.Tests.dll -parallel none
+
+.PHONY: build test
