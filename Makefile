@@ -5,6 +5,7 @@ STUBS = stubs/libKriging.so stubs/libContour.so
 
 build: $(STUBS)
 	dotnet build tests
+	dotnet build example
 
 test: build
 	xvfb-run -a mono $(RUNNER) tests/bin/Debug/net48/ContourPlotControl.Tests.dll -parallel none -noshadow
