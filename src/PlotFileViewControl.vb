@@ -792,6 +792,8 @@ L0:
         ContourCanvasSetLineWidth(0)
 
         ContourAxisSimpleDraw()
+        g.ReleaseHdc()
+        g.Dispose()
 
     End Sub
 
