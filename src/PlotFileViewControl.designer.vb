@@ -29,6 +29,7 @@ Partial Class PlotFileViewControl
         Me.Panel1 = New System.Windows.Forms.Panel()
         Me.btnDefaults = New System.Windows.Forms.Button()
         Me.btnRefresh = New System.Windows.Forms.Button()
+        Me.copyButton = New System.Windows.Forms.Button()
         Me.numInterval = New System.Windows.Forms.NumericUpDown()
         Me.Label3 = New System.Windows.Forms.Label()
         Me.numMaxZ = New System.Windows.Forms.NumericUpDown()
@@ -67,6 +68,7 @@ Partial Class PlotFileViewControl
         '
         'Panel1
         '
+        Me.Panel1.Controls.Add(Me.copyButton)
         Me.Panel1.Controls.Add(Me.btnDefaults)
         Me.Panel1.Controls.Add(Me.btnRefresh)
         Me.Panel1.Controls.Add(Me.numInterval)
@@ -89,6 +91,15 @@ Partial Class PlotFileViewControl
         Me.btnDefaults.TabIndex = 7
         Me.btnDefaults.Text = "Default"
         Me.btnDefaults.UseVisualStyleBackColor = True
+        '
+        'copyButton
+        '
+        Me.copyButton.Location = New System.Drawing.Point(575, 6)
+        Me.copyButton.Name = "copyButton"
+        Me.copyButton.Size = New System.Drawing.Size(54, 23)
+        Me.copyButton.TabIndex = 8
+        Me.copyButton.Text = "Copy"
+        Me.copyButton.UseVisualStyleBackColor = True
         '
         'btnRefresh
         '
@@ -196,5 +207,6 @@ Partial Class PlotFileViewControl
     Friend WithEvents numInterval As System.Windows.Forms.NumericUpDown
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents btnDefaults As System.Windows.Forms.Button
+    Friend WithEvents copyButton As System.Windows.Forms.Button
     Friend WithEvents Panel2 As System.Windows.Forms.Panel
 End Class

@@ -113,7 +113,7 @@ Public Class PlotFileViewControl
     Private GlardZ(1000000) As Double
     Private GlnCount As Integer
     Private GlnMaxProgress As Integer
-    Private Sub copyButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub copyButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles copyButton.Click
 
         Dim bm As New Bitmap(Parent.Width, Parent.Height)
         Dim gr As Graphics = Graphics.FromImage(bm)

@@ -1,4 +1,5 @@
 Imports System.Collections.Generic
+Imports System.Reflection
 Imports System.Windows.Forms
 
 ' Hosts the control on a shown form, as a host program does, and pumps its messages.
@@ -42,7 +43,8 @@ Public Class TestHost
         End While
     End Sub
 
-    ' Runs an action that shows a modal message box; closes the box and returns its text.
+    ' Runs an action that shows a modal message box; closes the box and returns its caption and
+    ' message (Mono draws the message itself and keeps it in the field msgbox_text).
     Public Shared Function MessageOf(action As Action) As String
         Dim text As String = Nothing
         Dim timer As New Timer With {.Interval = 100}
@@ -50,7 +52,8 @@ Public Class TestHost
             Sub()
                 For Each f As Form In Application.OpenForms
                     If f.Modal Then
-                        text = String.Join(" ", GetTexts(f))
+                        Dim message = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        text = f.Text & ": " & CStr(message?.GetValue(f))
                         f.Close()
                         timer.Stop()
                         Exit For
@@ -61,15 +64,6 @@ Public Class TestHost
         action()
         timer.Dispose()
         Return text
-    End Function
-
-    Private Shared Iterator Function GetTexts(c As Control) As IEnumerable(Of String)
-        Yield c.Text
-        For Each child As Control In c.Controls
-            For Each t In GetTexts(child)
-                Yield t
-            Next
-        Next
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
