@@ -25,45 +25,54 @@ Public Class TestHost
         Return list
     End Function
 
-    Public Function Box(name As String) As NumericUpDown
-        Return CType(Control.Controls.Find(name, True)(0), NumericUpDown)
+    Public Function Find(Of T As Control)(name As String) As T
+        Return CType(Control.Controls.Find(name, True)(0), T)
     End Function
 
-    Public Sub Click(name As String)
-        CType(Control.Controls.Find(name, True)(0), Button).PerformClick()
+    Public Function Limits() As Decimal()
+        Return {Find(Of NumericUpDown)("numMinZ").Value, Find(Of NumericUpDown)("numMaxZ").Value,
+                Find(Of NumericUpDown)("numInterval").Value}
+    End Function
+
+    Public Sub SetLimits(min As Decimal, max As Decimal, interval As Decimal)
+        Find(Of NumericUpDown)("numMinZ").Value = min
+        Find(Of NumericUpDown)("numMaxZ").Value = max
+        Find(Of NumericUpDown)("numInterval").Value = interval
     End Sub
 
-    ' Pumps messages until the calculation is drawn, or fails after ten seconds.
-    Public Sub WaitForPlot()
-        Dim deadline = DateTime.Now.AddSeconds(10)
-        While Control.IsInProgress()
-            If DateTime.Now > deadline Then Throw New TimeoutException("the plot was not drawn")
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        End While
-    End Sub
-
-    ' Runs an action that shows a modal message box; closes the box and returns its caption and
-    ' message (Mono draws the message itself and keeps it in the field msgbox_text).
-    Public Shared Function MessageOf(action As Action) As String
-        Dim text As String = Nothing
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick,
+    ' Pumps messages for the given time, or until the calculation is drawn when none is given.
+    ' Returns the message boxes shown meanwhile, as MessageOf does.
+    Public Function WaitForPlot(Optional milliseconds As Integer = 0) As String
+        Return MessageOf(
             Sub()
-                For Each f As Form In Application.OpenForms
-                    If f.Modal Then
-                        Dim message = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                        text = f.Text & ": " & CStr(message?.GetValue(f))
-                        f.Close()
-                        timer.Stop()
-                        Exit For
-                    End If
-                Next
-            End Sub
-        timer.Start()
-        action()
-        timer.Dispose()
-        Return text
+                Dim deadline = DateTime.Now.AddMilliseconds(If(milliseconds > 0, milliseconds, 10000))
+                While DateTime.Now < deadline AndAlso (milliseconds > 0 OrElse Control.IsInProgress())
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(10)
+                End While
+            End Sub)
+    End Function
+
+    ' Runs an action, closing each modal message box it shows; returns their captions and
+    ' messages (Mono draws the message itself and keeps it in the field msgbox_text), or Nothing.
+    Public Shared Function MessageOf(action As Action) As String
+        Dim texts As New List(Of String)
+        Using timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    For Each f As Form In Application.OpenForms
+                        If f.Modal Then
+                            Dim message = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                            texts.Add(f.Text & ": " & CStr(message?.GetValue(f)))
+                            f.Close()
+                            Exit For
+                        End If
+                    Next
+                End Sub
+            timer.Start()
+            action()
+        End Using
+        Return If(texts.Count = 0, Nothing, String.Join(" | ", texts))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
