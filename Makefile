@@ -7,6 +7,7 @@ build: $(STUBS)
 	dotnet build tests
 	dotnet build example
 
+# -noshadow: a shadow copy of the assemblies would leave the stubs' libraries behind.
 test: build
 	xvfb-run -a mono $(RUNNER) tests/bin/Debug/net48/ContourPlotControl.Tests.dll -parallel none -noshadow
 
