@@ -20,7 +20,7 @@ static Piece *lines, *polygons;
 static int lineCount, polygonCount, lineCapacity, polygonCapacity;
 
 /* What the drawing calls were given. */
-static long hdc;
+static int hdc;
 static int width, height, xyRate, lineWidth, lineColor, textColor, fontHeight, polygonColor;
 static int labelDecimals, scaleCount, scaleDecimals, scaleBoundaries, scaleMinColor, scaleMaxColor;
 static int scaleColors[1024], axisCount, axisFontHeight[MAX_AXES], clipRegion;
@@ -235,7 +235,7 @@ int ContourGetPolygonColorIndex(int idx)
 }
 
 /* The drawing stand-in. */
-int ContourCanvasSetHDC(long h) { hdc = h; return RC_OK; }
+int ContourCanvasSetHDC(int h) { hdc = h; return RC_OK; }
 int ContourCanvasSetXYRate(int rate) { xyRate = rate; return RC_OK; }
 int ContourCanvasSetSize(int w, int h) { width = w; height = h; return RC_OK; }
 int ContourCanvasSetFontHeight(int h) { fontHeight = h; return RC_OK; }
