@@ -121,6 +121,7 @@ Public Class PlotFileViewControl
         ' captured.
         gr.CopyFromScreen(Parent.Location, New Point(0, 0), Parent.Size)
         Clipboard.SetImage(bm)
+        gr.Dispose()
 
         Call MessageBox.Show("Plot successfully copied", "pDsAUSMOD", _
             MessageBoxButtons.OK, MessageBoxIcon.Information)
