@@ -21,16 +21,16 @@ Public Class PlotFileViewControl
 
     End Sub
 
-    Private m_isCountInit As Boolean
+    Private m_isInitialized As Boolean
     Private m_useUpdatedLimits As Boolean
     Private m_plotPoints As List(Of PlotPoint)
     Private m_title As String
 
     Public Sub LoadPlotPoints(ByVal plotPoints As List(Of PlotPoint), ByVal title As String)
         ' Native Kriging and Contour objects are created once per control. Later loads reuse them.
-        If m_isCountInit = False Then
+        If m_isInitialized = False Then
             Init()
-            m_isCountInit = True
+            m_isInitialized = True
         End If
 
         ' A new point set always returns to automatic limits, discarding any values the user
@@ -613,7 +613,7 @@ L0:
 
     Public Sub FClose()
 
-        ' m_isCountInit stays True, so a later LoadPlotPoints will not recreate the native
+        ' m_isInitialized stays True, so a later LoadPlotPoints will not recreate the native
         ' objects.
         KrigingDelete()
         ContourDelete()
