@@ -77,7 +77,7 @@ Public Class PlotFileViewControl
 
     Public Declare Function KrigingIsFinish Lib "Kriging" () As Integer
 
-    Public Declare Function KrigingGetValues Lib "Kriging" (ByRef dC0 As Double) As Integer
+    Public Declare Function KrigingGetValues Lib "Kriging" (ByRef aV As Double) As Integer
 
     Public Declare Function KrigingSetBlockKriging Lib "Kriging" (ByVal n As Integer) As Integer
 
@@ -715,9 +715,9 @@ L0:
         Dim k As Integer
 
         Dim r As Integer
-        Dim n2 As Long
-        Dim dX1 As Double
-        Dim c, d, e, f As Integer
+        Dim nCount As Long
+        Dim dValue As Double
+        Dim axisRight, axisTop, axisBottom, axisLeft As Integer
         ' The grid is always 50 by 50 from InitGridding. Any larger grid is not drawn.
         If GlnRowCount > 50 Or GlnColumnCount > 50 Then
             Exit Sub
@@ -728,19 +728,19 @@ L0:
         Dim w As Double = PictureBox1.Width
         Dim h As Double = PictureBox1.Height
 
-        e = ContourAxisAdd("bottom")
-        d = ContourAxisAdd("top")
-        f = ContourAxisAdd("left")
-        c = ContourAxisAdd("right")
+        axisBottom = ContourAxisAdd("bottom")
+        axisTop = ContourAxisAdd("top")
+        axisLeft = ContourAxisAdd("left")
+        axisRight = ContourAxisAdd("right")
 
-        ContourAxisSetFontHeight(e, 12)
-        ContourAxisSetFontHeight(d, 12)
-        ContourAxisSetFontHeight(f, 12)
-        ContourAxisSetFontHeight(c, 12)
+        ContourAxisSetFontHeight(axisBottom, 12)
+        ContourAxisSetFontHeight(axisTop, 12)
+        ContourAxisSetFontHeight(axisLeft, 12)
+        ContourAxisSetFontHeight(axisRight, 12)
 
-        ContourAxisSetTitle(e, "X (metres)")
-        ContourAxisSetTitle(f, "Y (metres)")
-        ContourAxisSetTitle(d, Path.GetFileName(m_title))
+        ContourAxisSetTitle(axisBottom, "X (metres)")
+        ContourAxisSetTitle(axisLeft, "Y (metres)")
+        ContourAxisSetTitle(axisTop, Path.GetFileName(m_title))
 
         ' The canvas draws through this control's device context. It must be set before any canvas
         ' or axis drawing call.
@@ -771,21 +771,21 @@ L0:
         ContourCreateClipRegion()
         '
         For k = 0 To ContourGetPolygonsCount() - 1
-            GlnPoints = ContourGetPolygonsParameters(k, n2, dX1)
+            GlnPoints = ContourGetPolygonsParameters(k, nCount, dValue)
             Dim colorIndex As Long = ContourGetPolygonColorIndex(k)
             ' Vertex arrays hold 10001 values. A polygon or polyline must not return more vertices
             ' than that.
-            ContourGetPolygonVertices(k, n2, GldLineCoordX(0), GldLineCoordY(0))
+            ContourGetPolygonVertices(k, nCount, GldLineCoordX(0), GldLineCoordY(0))
             ContourCanvasSetPolygonColorIndex(colorIndex)
-            ContourCanvasDrawPolygonContour(n2, GldLineCoordX(0), GldLineCoordY(0))
+            ContourCanvasDrawPolygonContour(nCount, GldLineCoordX(0), GldLineCoordY(0))
 
         Next
         '
         For k = 0 To ContourGetPolylinesCount() - 1
-            GlnPoints = ContourGetPolylineParameters(k, n2, dX1)
-            ContourCanvasSetLabelValue(dX1)
-            ContourGetPolylineVertices(k, n2, GldLineCoordX(0), GldLineCoordY(0))
-            ContourCanvasDrawContour(n2, GldLineCoordX(0), GldLineCoordY(0))
+            GlnPoints = ContourGetPolylineParameters(k, nCount, dValue)
+            ContourCanvasSetLabelValue(dValue)
+            ContourGetPolylineVertices(k, nCount, GldLineCoordX(0), GldLineCoordY(0))
+            ContourCanvasDrawContour(nCount, GldLineCoordX(0), GldLineCoordY(0))
 
         Next
 
