@@ -319,8 +319,7 @@ L0:
         Dim i As Integer
 
         Dim r As Integer
-        i = 1
-        KrigingSetBlockKriging(i)
+        KrigingSetBlockKriging(1)
         ' Element 0 is passed by reference together with the count, so each array must hold at
         ' least GlnCount values.
         r = KrigingSetData(GlnCount, GlardX(0), GlardY(0), GlardZ(0))
@@ -429,8 +428,7 @@ L0:
             numMinZ.Value = dMin
             numMaxZ.Value = dMax
             Dim dDiff As Double = dMax - dMin
-            Dim c As Integer = 11
-            numInterval.Value = dDiff / (c - 1)
+            numInterval.Value = dDiff / 10
         End If
 
 
@@ -595,8 +593,6 @@ L0:
         RC_OK = 0
         Dim RC_ERROR As Integer
         RC_ERROR = -1
-        Dim RC_EXIST As Integer
-        RC_EXIST = 1
         Dim r As Integer
         On Error GoTo L0
         r = ContourCreate()
@@ -629,10 +625,6 @@ L0:
         CONTOUR_RC_NO_MEMORY = -2
         CONTOUR_RC_EXIST = 1
         CONTOUR_RC_NO_EXIST = 2
-        Dim w, h As Double
-
-        w = PictureBox1.Width
-        h = PictureBox1.Height
         On Error GoTo L0
         Dim r, n, i, k As Integer
         Dim dStep As Double
@@ -714,7 +706,6 @@ L0:
 
         Dim k As Integer
 
-        Dim r As Integer
         Dim nCount As Long
         Dim dValue As Double
         Dim axisRight, axisTop, axisBottom, axisLeft As Integer
@@ -724,9 +715,6 @@ L0:
         End If
         Dim g As Graphics = Me.PictureBox1.CreateGraphics
         g.Clear(Color.White)
-
-        Dim w As Double = PictureBox1.Width
-        Dim h As Double = PictureBox1.Height
 
         axisBottom = ContourAxisAdd("bottom")
         axisTop = ContourAxisAdd("top")
