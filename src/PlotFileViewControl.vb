@@ -174,8 +174,8 @@ Public Class PlotFileViewControl
         GlnRowCount = 50
         GlnColumnCount = 50
 
-        ' A missing DLL or entry point raises an exception that On Error routes to L0.
-        On Error GoTo L0
+        ' A missing DLL or entry point raises an exception that On Error routes to ErrorHandler.
+        On Error GoTo ErrorHandler
         Dim r As Integer = KrigingCreate()
         ' RC_EXIST is treated as success because the object already exists.
         If r = KRIGING_RC_OK Then
@@ -184,7 +184,7 @@ Public Class PlotFileViewControl
             MsgBox("Can't create object Kriging")
         End If
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox("Function KrigingCreate is missing")
 
     End Sub
@@ -309,7 +309,7 @@ L0:
         Dim dXmin, dYmin As Double
         Dim dXmax, dYmax As Double
 
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         ' s_inProgress is ThreadStatic and Shared. It is only seen on the thread that set it, and
         ' every control on that thread shares it. Only a completed FinishKrigingThread clears it.
         s_inProgress = True
@@ -376,7 +376,7 @@ L0:
         ProgressBar1.Value = ProgressBar1.Minimum
         ProgressBar1.Visible = True
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox("Function KrigingSetData is missing")
 
     End Sub
@@ -403,7 +403,7 @@ L0:
     Public Sub FinishKrigingThread()
 
         Dim dMin, dMax As Double
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         KrigingGetValues(GlardV(0))
         Dim i As Integer
         ' The estimate holds GlnColumnCount * GlnRowCount values, which is 2500 for the 50 by 50
@@ -423,7 +423,8 @@ L0:
         If (Not m_useUpdatedLimits) Then
             ' Default limits use 11 levels, that is 10 equal intervals. For example, a range of 0
             ' to 5 gives an interval of 0.5. A grid maximum above 10000 exceeds numMaxZ.Maximum.
-            ' The assignment then throws and control jumps to L0, which leaves s_inProgress set.
+            ' The assignment then throws and control jumps to ErrorHandler, which leaves
+            ' s_inProgress set.
             ContourGridGetMinMax(dMin, dMax)
             numMinZ.Value = dMin
             numMaxZ.Value = dMax
@@ -434,7 +435,7 @@ L0:
 
         s_inProgress = False
         Exit Sub
-L0:
+ErrorHandler:
         MsgBox("Function KrigingGetValues is invalid")
     End Sub
 
@@ -594,7 +595,7 @@ L0:
         Dim RC_ERROR As Integer
         RC_ERROR = -1
         Dim r As Integer
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         r = ContourCreate()
         If r = RC_OK Then
         ElseIf r = RC_ERROR Then
@@ -602,7 +603,7 @@ L0:
         End If
         Exit Sub
 
-L0:
+ErrorHandler:
         MsgBox("Function ContourCreate is missing")
     End Sub
 
@@ -625,7 +626,7 @@ L0:
         CONTOUR_RC_NO_MEMORY = -2
         CONTOUR_RC_EXIST = 1
         CONTOUR_RC_NO_EXIST = 2
-        On Error GoTo L0
+        On Error GoTo ErrorHandler
         Dim r, n, i, k As Integer
         Dim dStep As Double
         r = ContourSetGrid(GlnColumnCount, GlnRowCount, GldColumnCoord(0), GldRowCoord(0), GlardV(0))
@@ -650,7 +651,8 @@ L0:
             dStep = CType(numInterval.Value, Double)
             ' The level count is rounded to Integer. For example, min 0, max 10 and interval 1
             ' give 11 levels. An interval of 0 makes the quotient infinite, the conversion fails,
-            ' and control jumps to L0. n must stay within the 1,000,001 slots of GdaContourValues.
+            ' and control jumps to ErrorHandler. n must stay within the 1,000,001 slots of
+            ' GdaContourValues.
             n = ((dMax - dMin) / (dStep)) + 1
         End If
 
@@ -683,7 +685,7 @@ L0:
 
         Exit Sub
 
-L0:
+ErrorHandler:
         MsgBox("Function ContourCreate is missing")
     End Sub
 
